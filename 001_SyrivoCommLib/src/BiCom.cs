@@ -1,6 +1,6 @@
 using System;
 using System.Runtime.InteropServices;
-using LibDef;
+using Syrivo.LibDef;
 
 namespace Syrivo.CommLib
 {

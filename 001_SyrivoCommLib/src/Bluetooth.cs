@@ -2,7 +2,7 @@ using System;
 using System.Runtime.InteropServices;
 using System.Text;
 
-using btLibDef = Syrivo.CommLib.LibDef;
+using btLibDef = Syrivo.LibDef;
 
 namespace Syrivo.CommLib
 {
