@@ -154,3 +154,29 @@ Friend Class KvListener
         listener.Stop()
     End Sub
 End Class
+
+''' <summary>Answers each message box the program shows with OK, as the user would, and keeps its caption.</summary>
+Friend Class Alerts
+    Implements IDisposable
+
+    Public ReadOnly Captions As New List(Of String)
+    Private WithEvents timer As New System.Windows.Forms.Timer()
+
+    Public Sub New()
+        timer.Interval = 50
+        timer.Start()
+    End Sub
+
+    Private Sub answer(ByVal sender As Object, ByVal e As EventArgs) Handles timer.Tick
+        For Each f As Form In Application.OpenForms.Cast(Of Form)().ToList()
+            If f.GetType().Name = "MessageBoxForm" Then
+                Captions.Add(f.Text)
+                f.Close()
+            End If
+        Next
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        timer.Dispose()
+    End Sub
+End Class
