@@ -8,8 +8,6 @@ namespace Syrivo.CommLib.Tests
 {
     public class RequestServerTests
     {
-        static StringBuilder S(string s) => new StringBuilder(s, 260);
-
         [Fact] // L13
         public void Settings_read_back_what_was_set()
         {

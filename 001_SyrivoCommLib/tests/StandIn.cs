@@ -1,6 +1,7 @@
 using System;
 using System.IO;
 using System.Runtime.InteropServices;
+using System.Text;
 using Syrivo.LibDef;
 using Xunit;
 
@@ -32,6 +33,8 @@ namespace Syrivo.CommLib.Tests
             File.WriteAllText(Far("devices"), "0011223344AA Peer One\n0011223344BB Peer Two\n");
             Bluetooth.btBluetoothOpen();
         }
+
+        public static StringBuilder S(string s) => new StringBuilder(s, 260);
 
         public static string LocalFile(string text)
         {

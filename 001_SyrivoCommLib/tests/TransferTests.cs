@@ -9,8 +9,6 @@ namespace Syrivo.CommLib.Tests
 {
     public class TransferTests
     {
-        static StringBuilder S(string s) => new StringBuilder(s, 260);
-
         static void Inbox(params string[] names)
         {
             if (Directory.Exists(Far("inbox"))) Directory.Delete(Far("inbox"), true);

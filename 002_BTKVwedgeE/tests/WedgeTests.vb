@@ -75,6 +75,7 @@ Public Class WedgeTests
             Assert.Equal(vbCr, common.terminator)
             Scanner.Scan("ア")
             Assert.Equal("WRS DM1.H 2 8341 0D00", kv.Take())
+            Pump(Function() main.connectflag = 0)
         End Using
     End Sub
 
