@@ -44,12 +44,7 @@ static int wlan_open;
 
 EXPORT int btWLANOpen(void) { wlan_open = 1; return BT_OK; }
 
-EXPORT int btWLANClose(void)
-{
-    if (!wlan_open) return BT_ERR_NOT_OPEN;
-    wlan_open = 0;
-    return BT_OK;
-}
+EXPORT int btWLANClose(void) { return shut(&wlan_open); }
 
 EXPORT int btWLANGetMacAddr(wchar16 *addr)
 {
@@ -195,9 +190,7 @@ static int link_up(int link, const bt_target *t)
 
 static int link_down(int link)
 {
-    if (!linked[link]) return BT_ERR_NOT_OPEN;
-    linked[link] = 0;
-    return BT_OK;
+    return shut(&linked[link]);
 }
 
 static int pick(const bt_target *list, uint32_t count, uint32_t index, bt_target *info)
@@ -514,9 +507,7 @@ EXPORT int btCommConnect(uint32_t timeout, uint32_t cancelKey)
 EXPORT int btCommDisconnect(uint32_t timeout, uint32_t cancelKey)
 {
     (void)timeout; (void)cancelKey;
-    if (!comm_session) return BT_ERR_NOT_OPEN;
-    comm_session = 0;
-    return BT_OK;
+    return shut(&comm_session);
 }
 
 EXPORT int btCommPutFile(wchar16 *localFile, wchar16 *remoteFile, int32_t overWrite, int32_t createFolder, uint32_t timeout, uint32_t cancelKey)

@@ -55,6 +55,13 @@ void to16(wchar16 *dst, size_t room, const char *src)
     dst[n] = 0;
 }
 
+int shut(int *flag)
+{
+    if (!*flag) return BT_ERR_NOT_OPEN;
+    *flag = 0;
+    return BT_OK;
+}
+
 /* ---- kept values ---- */
 
 typedef struct { int group; uint32_t a, b; size_t size; unsigned char value[1024]; } kv_entry;

@@ -34,6 +34,9 @@ char *u8(const wchar16 *s);
 void to16(wchar16 *dst, size_t room, const char *src);
 size_t len16(const wchar16 *s);
 
+/* Clears an open or connected flag: BT_ERR_NOT_OPEN when it was not set. */
+int shut(int *flag);
+
 /* Values kept by key: group, two ids. Get returns BT_ERR_NOT_FOUND when nothing was set. */
 int kv_set(int group, uint32_t a, uint32_t b, const void *value, size_t size);
 int kv_get(int group, uint32_t a, uint32_t b, void *value, size_t size);

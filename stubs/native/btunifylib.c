@@ -100,15 +100,8 @@ EXPORT int btComm2Listen(uint32_t timeout, wchar16 *filename)
 
 EXPORT int btComm2Connect(uint32_t timeout) { CALL(); (void)timeout; comm2_session = 1; return BT_OK; }
 
-static int end_session(void)
-{
-    if (!comm2_session) return BT_ERR_NOT_OPEN;
-    comm2_session = 0;
-    return BT_OK;
-}
-
-EXPORT int btComm2Disconnect(uint32_t timeout) { CALL(); (void)timeout; return end_session(); }
-EXPORT int btComm2Cancel(void) { CALL(); return end_session(); }
+EXPORT int btComm2Disconnect(uint32_t timeout) { CALL(); (void)timeout; return shut(&comm2_session); }
+EXPORT int btComm2Cancel(void) { CALL(); return shut(&comm2_session); }
 
 EXPORT int btComm2PutFile(wchar16 *localFile, wchar16 *remoteFile, uint32_t timeout)
 {
