@@ -23,7 +23,7 @@ $(NATIVE)/libbtUnifyLib.dll.so: stubs/native/btunifylib.c stubs/native/btcommon.
 
 test: all
 	dotnet test 001_SyrivoCommLib/tests --no-build
-	cd 002_BTKVwedgeE/tests/bin/Debug/net48 && xvfb-run -a mono $(RUNNER) BTKVwedgeE.Tests.dll -parallel none < /dev/null
+	cd 002_BTKVwedgeE/tests/bin/Debug/net48 && xvfb-run -a -s "-screen 0 480x640x24" mono $(RUNNER) BTKVwedgeE.Tests.dll -parallel none < /dev/null
 
 example: all
 	dotnet run --project 001_SyrivoCommLib/example --no-build

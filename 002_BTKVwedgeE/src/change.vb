@@ -110,7 +110,7 @@ Module change
         End If
     End Sub
     ''' <summary>
-    ''' Depth-first, with each parent listed before its children; a control with no children gives
+    ''' Depth-first, with each parent listed after its children; a control with no children gives
     ''' an empty array.
     ''' </summary>
     Public Function GetAllControls(ByVal top As System.Windows.Forms.Control) As System.Windows.Forms.Control()
@@ -119,8 +119,8 @@ Module change
 
         For Each c In top.Controls
             '子コントロールを再帰的に取得
-            list.Add(c)
             list.AddRange(GetAllControls(c))
+            list.Add(c)
         Next c
 
         'Control[]にして返す

@@ -122,6 +122,7 @@ Public Class user_setting
             Else
                 iptext4.Text = ip(3)
             End If
+            ip = New String() {iptext1.Text, iptext2.Text, iptext3.Text, iptext4.Text}
 
             ' The port must be 1024-65535, which is above the well-known port range.
             If (Integer.Parse(common.status(2)) < 1024 Or Integer.Parse(common.status(2)) > 65535) Then
@@ -142,6 +143,7 @@ Public Class user_setting
             common.status(0) = "1"
 
             common.status(1) = "192.168.100.10"
+            ReDim ip(3)
             ip(0) = "192"
             ip(1) = "168"
             ip(2) = "100"
@@ -303,7 +305,7 @@ Public Class user_setting
             Else
                 If p = 0 Then
 
-                    ' CDbl compares the value before Integer.Parse stores it.
+                    ' CDbl compares the value before CInt stores it.
                     If (CDbl(textlist(p).Text) > 223 Or CDbl(textlist(p).Text) < 1) Then
                         common.ng()
                         MessageBox.Show("Set IPaddress range 1-223 in 1 octet.", "Alert", MessageBoxButtons.OK, MessageBoxIcon.Warning, MessageBoxDefaultButton.Button1)
@@ -314,7 +316,7 @@ Public Class user_setting
                     End If
 
                     ' Parsing and reprinting drops leading zeros, so "010" is stored as "10".
-                    ip(p) = Integer.Parse(textlist(p).Text).ToString()
+                    ip(p) = CInt(textlist(p).Text).ToString()
 
 
                 ElseIf p = 3 Then
@@ -326,7 +328,7 @@ Public Class user_setting
                         textlist(p).Focus()
                         Exit Sub
                     End If
-                    ip(p) = Integer.Parse(textlist(p).Text).ToString()
+                    ip(p) = CInt(textlist(p).Text).ToString()
 
                 Else
 
@@ -339,7 +341,7 @@ Public Class user_setting
                         Exit Sub
                     End If
 
-                    ip(p) = Integer.Parse(textlist(p).Text).ToString()
+                    ip(p) = CInt(textlist(p).Text).ToString()
                 End If
 
                 textlist(p).ForeColor = Color.Black
@@ -383,9 +385,9 @@ Public Class user_setting
                     port_text.Focus()
 
                 Else
-                    ' UInteger.Parse drops leading zeros, so "08501" becomes "8501". MaxLength 5
+                    ' CUInt drops leading zeros, so "08501" becomes "8501". MaxLength 5
                     ' allows up to 99999, and the check above catches values over 65535.
-                    common.status(2) = UInteger.Parse(port_text.Text).ToString()
+                    common.status(2) = CUInt(port_text.Text).ToString()
                     port_text.ForeColor = Color.Black
                     port_text.BackColor = Color.White
 
@@ -545,7 +547,7 @@ Public Class user_setting
 
                 Else
                     ' Leading zeros are dropped, so "011000" becomes "11000".
-                    common.status(6) = UInteger.Parse(dm_text.Text).ToString()
+                    common.status(6) = CUInt(dm_text.Text).ToString()
                     dm_text.ForeColor = Color.Black
                     dm_text.BackColor = Color.White
 

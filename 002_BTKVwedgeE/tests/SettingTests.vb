@@ -28,6 +28,15 @@ Public Class SettingTests
             New String() {setting.iptext1.Text, setting.iptext2.Text, setting.iptext3.Text, setting.iptext4.Text, setting.port_text.Text, setting.dm_text.Text, setting.ComboBox1.Text})
         Assert.True(setting.light_combo.Enabled AndAlso setting.light_combo.Checked)
         Assert.True(setting.small_combo.Enabled AndAlso setting.small_combo.Checked)
+        CloseAll()
+        setting = Open("", "1", "127.0.0", "8600", "0", "3", "0", "200")
+        Assert.Equal("192.168.100.1", String.Join(".", setting.iptext1.Text, setting.iptext2.Text, setting.iptext3.Text, setting.iptext4.Text))
+        ' On this 480-wide screen a tab control's nested label is scaled once, with the tab control.
+        Dim form As New Form(), tabs As New TabControl(), page As New TabPage(), label As New Label()
+        tabs.Font = New Font("Tahoma", 8)
+        page.Controls.Add(label) : tabs.TabPages.Add(page) : form.Controls.Add(tabs)
+        change.QVGAtoVGA(form)
+        Assert.Equal(16.0F, label.Font.Size)
     End Sub
 
     <Fact()> _
@@ -60,16 +69,18 @@ Public Class SettingTests
             Tuple.Create(setting.iptext1, "1.5", False, "10"), Tuple.Create(setting.iptext3, "256", True, "0"),
             Tuple.Create(setting.iptext3, "255", False, "255"), Tuple.Create(setting.iptext4, "0", True, "1"),
             Tuple.Create(setting.iptext4, "255", True, "1"), Tuple.Create(setting.iptext4, "254", False, "254"),
-            Tuple.Create(setting.port_text, "65536", True, "8600"), Tuple.Create(setting.port_text, "1024", False, "1024"),
+            Tuple.Create(setting.port_text, "65536", True, "8600"), Tuple.Create(setting.port_text, "1,024", False, "1,024"),
+            Tuple.Create(setting.iptext2, "1e2", False, "1e2"),
             Tuple.Create(setting.dm_text, "0", True, "200"), Tuple.Create(setting.dm_text, "65535", True, "200"),
-            Tuple.Create(setting.dm_text, "x", False, "200"), Tuple.Create(setting.dm_text, "65534", False, "65534")}
+            Tuple.Create(setting.dm_text, "x", False, "200"), Tuple.Create(setting.dm_text, "&H400", False, "&H400"),
+            Tuple.Create(setting.dm_text, "65534", False, "65534")}
         For Each c In cases
             Enter(c.Item1, c.Item2, c.Item3)
             Assert.Equal(c.Item4, c.Item1.Text)
         Next
         Assert.Equal(New String() {"1024", "65534"}, New String() {common.status(2), common.status(6)})
         setting.end_button.PerformClick()
-        Assert.Equal("10.0.255.254", common.status(1))
+        Assert.Equal("10.100.255.254", common.status(1))
     End Sub
 
     <Fact()> _
