@@ -88,11 +88,10 @@ EXPORT int btWLANGetProperty(uint32_t id, int32_t *value) { return keep(wlan_ope
 
 EXPORT int btSendSNMPMonitorInfo(void)
 {
-    char mac[64] = "", *line, *path = far_path(NULL, "snmp.log");
+    char mac[64] = "", *line;
     mac_address(mac, sizeof mac);
-    int n = asprintf(&line, "%s %d\n", mac, wlan_open), ret = append_file(path, line, n);
+    int n = asprintf(&line, "%s %d\n", mac, wlan_open), ret = append_far("snmp.log", line, n);
     free(line);
-    free(path);
     return ret;
 }
 
@@ -436,9 +435,9 @@ EXPORT int btBluetoothHIDDeviceConnect(bt_target *info)
 EXPORT int btBluetoothHIDDeviceSend(uint32_t control_key, uint32_t key)
 {
     if (!linked[LINK_HIDDEV]) return BT_ERR_NOT_OPEN;
-    char *line, *path = far_path(NULL, "hid.log");
-    int n = asprintf(&line, "%u %u\n", control_key, key), ret = append_file(path, line, n);
-    free(line); free(path);
+    char *line;
+    int n = asprintf(&line, "%u %u\n", control_key, key), ret = append_far("hid.log", line, n);
+    free(line);
     if (ret == BT_OK) hid_leds ^= key == 0x53 ? 1 : key == 0x39 ? 2 : key == 0x47 ? 4 : 0;
     return ret;
 }
@@ -473,10 +472,7 @@ EXPORT int btBiComSend(unsigned char *buffer, uint32_t dsize, uint32_t output)
     (void)output;
     if (!buffer) return BT_ERR_PARAM;
     if (!linked[LINK_BICOM]) return BT_ERR_NOT_OPEN;
-    char *path = far_path(NULL, "bicom.out");
-    int ret = append_file(path, buffer, dsize);
-    free(path);
-    return ret;
+    return append_far("bicom.out", buffer, dsize);
 }
 
 EXPORT int btBiComDisconnect(void) { return link_down(LINK_BICOM); }

@@ -162,9 +162,11 @@ int copy_file(const char *src, const char *dst)
     return in && out ? BT_OK : BT_ERR_NOT_FOUND;
 }
 
-int append_file(const char *path, const void *data, size_t size)
+int append_far(const char *name, const void *data, size_t size)
 {
+    char *path = far_path(NULL, name);
     FILE *f = fopen(path, "ab");
+    free(path);
     if (!f) return BT_ERR_NO_FOLDER;
     fwrite(data, 1, size, f);
     fclose(f);

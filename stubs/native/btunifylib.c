@@ -232,13 +232,13 @@ EXPORT int btNIResolverRequest(uint32_t adapter, wchar16 *server_ip, uint32_t ti
     CALL();
     (void)timeout;
     struct in_addr addr;
-    char *ip = u8(server_ip), *nick = nickname ? u8(nickname) : strdup(""), *line, *path = far_path(NULL, "resolver.txt");
+    char *ip = u8(server_ip), *nick = nickname ? u8(nickname) : strdup(""), *line;
     int ret = BT_ERR_PARAM, n;
     if (ip && inet_pton(AF_INET, ip, &addr) == 1 && (n = asprintf(&line, "%s %u %s\n", ip, adapter, nick)) >= 0) {
-        ret = append_file(path, line, n);
+        ret = append_far("resolver.txt", line, n);
         free(line);
     }
-    free(ip); free(nick); free(path);
+    free(ip); free(nick);
     return ret;
 }
 
