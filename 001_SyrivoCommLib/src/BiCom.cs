@@ -12,19 +12,19 @@ namespace Syrivo.CommLib
         #region NATIVE_METHODS
 
         /***************
-         * BuleTooth対向機器への双方向通信接続要求
+         * Bluetooth対向機器への双方向通信接続要求
          */
         [DllImport("btCommLib.dll", EntryPoint = "btBiComConnect", CharSet = CharSet.Unicode)]
         private static extern int NATIVE_btBiComConnect(IntPtr info,uint timeout);
 
         /***************
-         * BuleTooth対向機器への双方向通信展開要求
+         * Bluetooth対向機器への双方向通信展開要求
          */
         [DllImport("btCommLib.dll", EntryPoint = "btBiComSend", CharSet = CharSet.Unicode)]
         private static extern int NATIVE_btBiComSend(IntPtr buffer, uint dsize, uint output);
 
         /***************
-         * BuleTooth対向機器への双方向通信切断要求
+         * Bluetooth対向機器への双方向通信切断要求
          */
         [DllImport("btCommLib.dll", EntryPoint = "btBiComDisconnect", CharSet = CharSet.Unicode)]
         private static extern int NATIVE_btBiComDisconnect();
@@ -46,7 +46,7 @@ namespace Syrivo.CommLib
         #region EXPORT_METHODS
 
         /***************
-         * BuleTooth対向機器への双方向通信接続要求
+         * Bluetooth対向機器への双方向通信接続要求
          */
         public static int btBiComConnect(Nullable<BT_BLUETOOTH_TARGET> info, uint timeout)
         {
@@ -54,32 +54,32 @@ namespace Syrivo.CommLib
             // afterwards. The native side receives a pointer that is valid only for the duration
             // of the call.
             int ret = 0;
-            Nullable<BT_BLUETOOTH_TARGET> info_temp_1 = new Nullable<BT_BLUETOOTH_TARGET>(new BT_BLUETOOTH_TARGET());
+            Nullable<BT_BLUETOOTH_TARGET> info_ = new BT_BLUETOOTH_TARGET();
             // The size comes from the struct type, so allocating before the null check below still
             // gives the right size.
-            IntPtr info_temp_ptr_2 = System.Runtime.InteropServices.Marshal.AllocCoTaskMem(System.Runtime.InteropServices.Marshal.SizeOf(info_temp_1));
+            IntPtr infoPtr = Marshal.AllocCoTaskMem(Marshal.SizeOf(info_));
             // A null info is never passed as a null pointer. The fixed placeholder target below is
             // marshalled in its place.
             if (!info.HasValue)
             {
-                info_temp_1 = new Nullable<BT_BLUETOOTH_TARGET>(new BT_BLUETOOTH_TARGET { addr = "FFFFFFFFFFFF", name = "KEYENCE_NULL_ARG_1" });
+                info_ = new BT_BLUETOOTH_TARGET { addr = "FFFFFFFFFFFF", name = "KEYENCE_NULL_ARG_1" };
             }
             else
             {
-                info_temp_1 = info;
+                info_ = info;
             }
             // fDeleteOld is false because the block is freshly allocated and holds no earlier
             // structure to release.
-            System.Runtime.InteropServices.Marshal.StructureToPtr(info_temp_1, info_temp_ptr_2, false);
-            ret = NATIVE_btBiComConnect(info_temp_ptr_2, timeout);
+            Marshal.StructureToPtr(info_, infoPtr, false);
+            ret = NATIVE_btBiComConnect(infoPtr, timeout);
             // The block is freed straight after the native call returns, so the native side must
             // not keep the pointer.
-            System.Runtime.InteropServices.Marshal.FreeCoTaskMem(info_temp_ptr_2);
+            Marshal.FreeCoTaskMem(infoPtr);
             return ret;
         }
 
         /***************
-         * BuleTooth対向機器への双方向通信展開要求
+         * Bluetooth対向機器への双方向通信展開要求
          */
         public static int btBiComSend(IntPtr buffer, uint dsize, uint output)
         {
@@ -91,7 +91,7 @@ namespace Syrivo.CommLib
         }
 
         /***************
-         * BuleTooth対向機器への双方向通信切断要求
+         * Bluetooth対向機器への双方向通信切断要求
          */
         public static int btBiComDisconnect()
         {

@@ -291,12 +291,12 @@ namespace Syrivo.CommLib
                 // The native side writes into a scratch buffer one character larger than the
                 // caller's Capacity, which leaves room for the terminating null. For example, a
                 // Capacity of 260 gives a 261-character buffer.
-                StringBuilder temp_1 = new StringBuilder("", (outFileName.Capacity + 1));
-                ret = NATIVE_btComm2UnCompressFile(compressFile, temp_1, overwrite, timeout);
+                StringBuilder outFileName_int = new StringBuilder("", outFileName.Capacity + 1);
+                ret = NATIVE_btComm2UnCompressFile(compressFile, outFileName_int, overwrite, timeout);
                 // The caller's builder is cleared and refilled with the result even when ret
                 // signals failure, so its earlier contents are always lost.
                 outFileName.Length = 0;
-                outFileName.Insert(0, temp_1.ToString());
+                outFileName.Insert(0, outFileName_int.ToString());
             }
 
             return ret;
@@ -389,10 +389,10 @@ namespace Syrivo.CommLib
                 // The scratch buffer is one character larger than the caller's Capacity, leaving
                 // room for the null terminator. The caller's builder is then cleared and refilled
                 // from it regardless of ret.
-                StringBuilder temp_1 = new StringBuilder("", (ipAddr.Capacity + 1));
-                ret = NATIVE_btGetHostIPaddr(temp_1);
+                StringBuilder ipAddr_int = new StringBuilder("", ipAddr.Capacity + 1);
+                ret = NATIVE_btGetHostIPaddr(ipAddr_int);
                 ipAddr.Length = 0;
-                ipAddr.Insert(0, temp_1.ToString());
+                ipAddr.Insert(0, ipAddr_int.ToString());
             }
 
             return ret;
@@ -425,10 +425,10 @@ namespace Syrivo.CommLib
             {
                 // This follows the same scratch-buffer pattern as btGetHostIPaddr: Capacity + 1
                 // characters, then the caller's builder is overwritten with the result.
-                StringBuilder temp_1 = new StringBuilder("", (nickname.Capacity + 1));
-                ret = NATIVE_btGetNickname(temp_1);
+                StringBuilder nickname_int = new StringBuilder("", nickname.Capacity + 1);
+                ret = NATIVE_btGetNickname(nickname_int);
                 nickname.Length = 0;
-                nickname.Insert(0, temp_1.ToString());
+                nickname.Insert(0, nickname_int.ToString());
             }
 
             return ret;
