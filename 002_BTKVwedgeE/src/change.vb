@@ -7,9 +7,9 @@ Module change
     ''' Width 200 becomes 100, Top 50 becomes 25 and a 9pt font becomes 4.5pt.
     ''' </summary>
     Public Sub VGAtoQVGA(ByRef top As System.Windows.Forms.Control)
-        Dim Cx, fx, Left As Integer
-        Dim Cy, fy, newTop As Integer
-        Dim wb, hb, tf As Single
+        Dim Cx, Left As Integer
+        Dim Cy, newTop As Integer
+        Dim tf As Single
         Dim hf, wf As Integer
 
         wf = System.Windows.Forms.Screen.PrimaryScreen.Bounds.Width
@@ -63,9 +63,9 @@ Module change
     ''' 8pt font becomes 16pt.
     ''' </summary>
     Public Sub QVGAtoVGA(ByRef top As System.Windows.Forms.Control)
-        Dim Cx, fx, Left As Integer
-        Dim Cy, fy, newTop As Integer
-        Dim wb, hb, tf As Single
+        Dim Cx, Left As Integer
+        Dim Cy, newTop As Integer
+        Dim tf As Single
         Dim hf, wf As Integer
 
         wf = System.Windows.Forms.Screen.PrimaryScreen.Bounds.Width

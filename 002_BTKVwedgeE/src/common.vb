@@ -91,7 +91,6 @@ Module common
         Dim msg As String = ""
         Dim propid As UInt32 = 0
         Dim value As IntPtr = Nothing
-        Dim flgset As UInt32 = 0
 
         ' Only these four models get the lighting property; any other model returns silently.
         If (strHttypeDef = "BT-W85" Or strHttypeDef = "BT-W150" Or strHttypeDef = "BT-W75" Or strHttypeDef = "BT-W155") Then
@@ -122,8 +121,6 @@ Module common
         Dim msg As String = ""
         Dim propid As UInt32 = 0
         Dim value As IntPtr = Nothing
-        Dim flgset1 As UInt32 = 0
-        Dim flgset2 As UInt32 = 0
 
         Dim qr As BT_CODESET_QR
         Dim dm As BT_CODESET_DM

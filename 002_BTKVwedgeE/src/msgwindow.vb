@@ -11,7 +11,6 @@ Public Class MsgWindow
     <System.Diagnostics.CodeAnalysis.SuppressMessage("Microsoft.Security", "CA2122:DoNotIndirectlyExposeMethodsWithLinkDemands")> _
     Protected Overrides Sub WndProc(ByRef msg As Microsoft.WindowsCE.Forms.Message)
 
-        Dim handled As Boolean = False           '処理完了フラグ
         Select Case (msg.Msg)
             Case WindowMessage.BT_MESSAGE_COMMUNICATION    '通信メッセージ
                 ' Queued data is flushed only when data_count is non-zero. The count is cleared
@@ -26,11 +25,8 @@ Public Class MsgWindow
                 End If
             Case WindowMessage.BT_MESSAGE_SCAN     'スキャンメッセージ
                 If (msg.WParam.ToInt32 = ScanMessage.BT_MSG_SCAN_DATA_DETECTED) Then
-                    Dim ret As Integer = 0 '結果
                     Dim buf() As Byte = Nothing    'バッファ
                     Dim len As Integer = 0     'バイト数
-                    Dim handledstring As String = ""        '取得データ
-                    Dim type As UInt32 = 0                 '種別
                     Dim hScanTicket As UInt32 = 0    'スキャンデータハンドル
                     Dim dummydata As UInt32 = 0
                     Dim dummyqr As New BT_SCAN_QR_REPORT

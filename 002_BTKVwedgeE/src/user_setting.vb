@@ -10,8 +10,6 @@ Imports System.IO
 ''' </summary>
 Public Class user_setting
 
-    Private Shared m_devnum As UInteger = 0
-
     ''' <summary>
     ''' Holds the last accepted text of each octet. A rejected entry is restored from here, and
     ''' end_status joins these four values into status(1).
@@ -39,15 +37,6 @@ Public Class user_setting
                 AddHandler textlist(i).LostFocus, AddressOf textlist_lostfocus
                 AddHandler textlist(i).KeyDown, AddressOf textlist_keydown
             Next
-
-            Dim retval As UInteger = 0
-            Dim retlen As Integer = 0
-            Dim devinfo As String = ""
-            Dim detail As UInteger = 0
-            Dim ptr As IntPtr
-
-            Dim oldHtype As UInteger = 0
-
 
             ' Only the listed models get the illumination switch. On them, status(3) "0" means off
             ' and any other value means on.
@@ -438,7 +427,7 @@ Public Class user_setting
         common.status(1) = ip(0) + "." + ip(1) + "." + ip(2) + "." + ip(3)
 
         ' The path comes from common.pathcheck, and the file is written in Shift_JIS.
-        sw = New StreamWriter(common.pathcheck + "\keyboardwedge.ini", False, System.Text.Encoding.GetEncoding("Shift_Jis"))
+        sw = New StreamWriter(common.pathcheck + "\" + common.setting_file, False, System.Text.Encoding.GetEncoding("Shift_Jis"))
 
         sw.Write(common.status(0) + vbCrLf)
         sw.Write(common.status(1) + vbCrLf)
@@ -474,7 +463,7 @@ Public Class user_setting
 
         sw.Close()
         'FORM上にないパラメータを設定し、config設定と合わせておく
-        common.keyset(&H7FFFFFF)
+        common.keyset(common.set_key_all)
         ' Shows the control that Load hid.
         b_wedge.Visible = True
         Me.Close()
