@@ -14,7 +14,7 @@ namespace Syrivo.CommLib.Tests
 
         public void Dispose() => Bluetooth.btBluetoothClose();
 
-        [Fact] // L1
+        [Fact]
         public void Radio_and_discovery()
         {
             Assert.Equal(5, RoundTrip(p => Bluetooth.btBluetoothSetLocalInfo(1, p), p => Bluetooth.btBluetoothGetLocalInfo(1, p), 5));
@@ -30,7 +30,7 @@ namespace Syrivo.CommLib.Tests
             Assert.Equal(NOT_OPEN, Bluetooth.btBluetoothInquiry(ref devnum));
         }
 
-        [Fact] // L2
+        [Fact]
         public void Pairing_lists_and_removes_the_device()
         {
             uint devnum = 9;
@@ -48,7 +48,7 @@ namespace Syrivo.CommLib.Tests
             Assert.Equal(0u, devnum);
         }
 
-        [Fact] // L3
+        [Fact]
         public void Serial_port_sends_and_receives()
         {
             byte[] data = Encoding.ASCII.GetBytes("ping");
@@ -68,7 +68,7 @@ namespace Syrivo.CommLib.Tests
             Marshal.FreeCoTaskMem(buf);
         }
 
-        [Fact] // L4
+        [Fact]
         public void Headset_keeps_its_gains()
         {
             uint spk = 0, mic = 0;
@@ -80,7 +80,7 @@ namespace Syrivo.CommLib.Tests
             Assert.Equal(0, Bluetooth.btBluetoothHSPDisconnect());
         }
 
-        [Fact] // L5
+        [Fact]
         public void Dial_up_needs_its_entry()
         {
             var prop = new BT_BLUETOOTH_DUN_PROPERTY { telnumber = "0451234567", username = "user", password = "secret" };
@@ -94,7 +94,7 @@ namespace Syrivo.CommLib.Tests
             Assert.Equal(0, Bluetooth.btBluetoothDUNDisconnect());
         }
 
-        [Fact] // L6
+        [Fact]
         public void File_transfer_puts_gets_and_deletes()
         {
             string local = LocalFile("ftp body"), back = local + ".back";
@@ -108,7 +108,7 @@ namespace Syrivo.CommLib.Tests
             Assert.Equal(0, Bluetooth.btBluetoothFTPDisconnect());
         }
 
-        [Fact] // L7
+        [Fact]
         public void Network_and_hid_host_connect_to_devices_in_range()
         {
             Assert.Equal(NOT_FOUND, Bluetooth.btBluetoothPANConnect(Away));
@@ -119,7 +119,7 @@ namespace Syrivo.CommLib.Tests
             Assert.Equal(0, Bluetooth.btBluetoothHIDDisconnect());
         }
 
-        [Fact] // L8
+        [Fact]
         public void Keyboard_device_sends_keys_and_reports_leds()
         {
             File.Delete(Far("hid.log"));
@@ -138,7 +138,7 @@ namespace Syrivo.CommLib.Tests
             Assert.Equal(0u, state);
         }
 
-        [Fact] // L9
+        [Fact]
         public void Connection_settings_are_kept_by_id()
         {
             Assert.Equal(30, RoundTrip(p => Bluetooth.btBluetoothSetConnectInfo(2, p), p => Bluetooth.btBluetoothGetConnectInfo(2, p), 30));
@@ -147,7 +147,7 @@ namespace Syrivo.CommLib.Tests
             Marshal.FreeCoTaskMem(other);
         }
 
-        [Fact] // L10
+        [Fact]
         public void Two_way_link_sends_to_the_peer()
         {
             File.Delete(Far("bicom.out"));

@@ -13,7 +13,7 @@ namespace Syrivo.CommLib.Tests
             .Where(n => n != "lo").OrderBy(n => n, StringComparer.Ordinal)
             .Select(n => File.ReadAllText($"/sys/class/net/{n}/address").Trim()).First();
 
-        [Fact] // L17
+        [Fact]
         public void Snmp_report_carries_mac_and_wlan_state()
         {
             File.Delete(Far("snmp.log"));
@@ -23,7 +23,7 @@ namespace Syrivo.CommLib.Tests
             Assert.Equal(FirstMac() + " 1\n", File.ReadAllText(Far("snmp.log")));
         }
 
-        [Fact] // L18
+        [Fact]
         public void Usb_reports_what_open_set_until_closed()
         {
             int enable = 0, connect = 0;
@@ -39,7 +39,7 @@ namespace Syrivo.CommLib.Tests
             Assert.Equal(NOT_OPEN, Usb.btUSBClose());
         }
 
-        [Fact] // L19
+        [Fact]
         public void Versions_and_network_adapter()
         {
             var core = new StringBuilder(64);
@@ -53,7 +53,7 @@ namespace Syrivo.CommLib.Tests
             Assert.Equal(3, RoundTrip(p => Utility.btSetNetworkAdapter(1, 2, p), p => Utility.btGetNetworkAdapter(1, 2, p), 3));
         }
 
-        [Fact] // L20
+        [Fact]
         public void Wireless_lan_mac_signal_and_properties()
         {
             File.WriteAllText(Far("signal"), "70\n45\n");

@@ -8,7 +8,7 @@ namespace Syrivo.CommLib.Tests
 {
     public class RequestServerTests
     {
-        [Fact] // L13
+        [Fact]
         public void Settings_read_back_what_was_set()
         {
             int enable = 0, sync = 0;
@@ -34,7 +34,7 @@ namespace Syrivo.CommLib.Tests
             Assert.Equal("DSN=stock", text.ToString());
         }
 
-        [Fact] // L14
+        [Fact]
         public void Database_runs_sql_and_gives_its_first_row()
         {
             File.Delete(Far("rq.db"));
@@ -69,7 +69,7 @@ namespace Syrivo.CommLib.Tests
             Assert.NotEqual(0, result);
         }
 
-        [Fact] // L15
+        [Fact]
         public void File_access_reads_and_writes_from_the_current_position()
         {
             Directory.CreateDirectory(Far("rq"));
@@ -103,7 +103,7 @@ namespace Syrivo.CommLib.Tests
             Assert.Equal(NOT_FOUND, result);
         }
 
-        [Fact] // L16
+        [Fact]
         public void User_request_puts_its_file_on_the_server()
         {
             Directory.CreateDirectory(Far("ud"));

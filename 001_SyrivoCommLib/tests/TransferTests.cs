@@ -20,7 +20,7 @@ namespace Syrivo.CommLib.Tests
             }
         }
 
-        [Fact] // L11
+        [Fact]
         public void First_protocol_moves_files_to_and_from_the_pc()
         {
             Inbox("first.txt", "second.txt");
@@ -42,7 +42,7 @@ namespace Syrivo.CommLib.Tests
             Assert.Equal(NOT_OPEN, KProtocol.btCommGetFile(waiting, S(local), 1000, 0));
         }
 
-        [Fact] // L12
+        [Fact]
         public void Second_protocol_transfers_compresses_and_logs()
         {
             uint value = 0;

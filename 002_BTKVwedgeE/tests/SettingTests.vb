@@ -19,7 +19,7 @@ Public Class SettingTests
     End Function
 
     <Fact()> _
-    Public Sub A4_the_settings_screen_opens_from_the_main_form_filled_from_status()
+    Public Sub The_settings_screen_opens_from_the_main_form_filled_from_status()
         Dim main As b_wedge = Start("BT-W150", "1", "127.0.0.1", "8600", "1", "7", "1", "200")
         Dim setting As user_setting = OpenSettings(main)
         Assert.True(setting.Visible)
@@ -50,7 +50,7 @@ Public Class SettingTests
     End Sub
 
     <Fact()> _
-    Public Sub A5_a_value_refused_gives_ng_and_the_last_accepted_value_back()
+    Public Sub A_value_refused_gives_ng_and_the_last_accepted_value_back()
         Dim setting As user_setting = Open("", "1", "127.0.0.1", "8600", "0", "3", "0", "200")
         Dim out As String = Enter(setting.iptext2, "x", False)
         Assert.Equal("0", setting.iptext2.Text)
@@ -84,7 +84,7 @@ Public Class SettingTests
     End Sub
 
     <Fact()> _
-    Public Sub A6_back_saves_the_ini_applies_the_terminator_and_shows_the_main_form()
+    Public Sub Back_saves_the_ini_applies_the_terminator_and_shows_the_main_form()
         Dim main As b_wedge = Start("", "1", "127.0.0.1", "8600", "0", "3", "0", "200")
         Dim setting As user_setting = OpenSettings(main)
         setting.ComboBox1.Text = "Tab"
@@ -116,7 +116,7 @@ Public Class SettingTests
     End Sub
 
     <Fact()> _
-    Public Sub A7_illumination_and_small_codes_reach_the_scanner_on_the_listed_models()
+    Public Sub Illumination_and_small_codes_reach_the_scanner_on_the_listed_models()
         Dim setting As user_setting = Open("BT-W150", "1", "127.0.0.1", "8600", "0", "3", "0", "200")
         Assert.Equal("btScanSetProperty 3842 1" & vbLf, Printed(Sub() Raise(setting.light_combo, "OnClick", EventArgs.Empty)).Replace(vbCr, ""))
         Assert.Equal("btScanSetProperty 8192 7" & vbLf & "btScanSetProperty 8704 3" & vbLf, Printed(Sub() Raise(setting.small_combo, "OnClick", EventArgs.Empty)).Replace(vbCr, ""))

@@ -10,7 +10,7 @@ Public Class WedgeTests
     End Sub
 
     <Fact()> _
-    Public Sub A1_start_reads_the_ini_and_sets_terminator_and_model()
+    Public Sub Start_reads_the_ini_and_sets_terminator_and_model()
         Dim main As b_wedge = Start("BT-W150", "1", "127.0.0.1", "8600", "1", "7", "2", "200")
         Assert.True(main.Visible)
         Assert.Equal(Path.GetDirectoryName(Ini()), common.pathcheck)
@@ -20,7 +20,7 @@ Public Class WedgeTests
     End Sub
 
     <Fact()> _
-    Public Sub A2_a_reading_is_written_with_its_terminator_into_the_dm_words()
+    Public Sub A_reading_is_written_with_its_terminator_into_the_dm_words()
         Using kv As New KvListener()
             Dim main As b_wedge = Start("", "1", "127.0.0.1", kv.Port, "0", "3", "0", "100")
             Scanner.Scan("AB1")
@@ -33,7 +33,7 @@ Public Class WedgeTests
     End Sub
 
     <Fact()> _
-    Public Sub A3_a_reading_the_kv_cannot_take_is_held_and_sent_after_the_next_write()
+    Public Sub A_reading_the_kv_cannot_take_is_held_and_sent_after_the_next_write()
         Dim port As String = FreePort().ToString()
         Dim main As b_wedge = Start("", "1", "127.0.0.1", port, "0", "3", "4", "100")
         Scanner.Scan("A")
