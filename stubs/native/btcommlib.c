@@ -90,7 +90,7 @@ EXPORT int btSendSNMPMonitorInfo(void)
 {
     char mac[64] = "", *line;
     mac_address(mac, sizeof mac);
-    int n = asprintf(&line, "%s %d\n", mac, wlan_open), ret = append_far("snmp.log", line, n);
+    int n = asprintf(&line, "%s %d\n", mac, wlan_open), ret = write_far("snmp.log", "ab", line, n);
     free(line);
     return ret;
 }
@@ -436,7 +436,7 @@ EXPORT int btBluetoothHIDDeviceSend(uint32_t control_key, uint32_t key)
 {
     if (!linked[LINK_HIDDEV]) return BT_ERR_NOT_OPEN;
     char *line;
-    int n = asprintf(&line, "%u %u\n", control_key, key), ret = append_far("hid.log", line, n);
+    int n = asprintf(&line, "%u %u\n", control_key, key), ret = write_far("hid.log", "ab", line, n);
     free(line);
     if (ret == BT_OK) hid_leds ^= key == 0x53 ? 1 : key == 0x39 ? 2 : key == 0x47 ? 4 : 0;
     return ret;
@@ -472,7 +472,7 @@ EXPORT int btBiComSend(unsigned char *buffer, uint32_t dsize, uint32_t output)
     (void)output;
     if (!buffer) return BT_ERR_PARAM;
     if (!linked[LINK_BICOM]) return BT_ERR_NOT_OPEN;
-    return append_far("bicom.out", buffer, dsize);
+    return write_far("bicom.out", "ab", buffer, dsize);
 }
 
 EXPORT int btBiComDisconnect(void) { return link_down(LINK_BICOM); }

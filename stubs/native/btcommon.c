@@ -162,10 +162,10 @@ int copy_file(const char *src, const char *dst)
     return in && out ? BT_OK : BT_ERR_NOT_FOUND;
 }
 
-int append_far(const char *name, const void *data, size_t size)
+int write_far(const char *name, const char *mode, const void *data, size_t size)
 {
     char *path = far_path(NULL, name);
-    FILE *f = fopen(path, "ab");
+    FILE *f = fopen(path, mode);
     free(path);
     if (!f) return BT_ERR_NO_FOLDER;
     fwrite(data, 1, size, f);

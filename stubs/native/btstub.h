@@ -50,8 +50,8 @@ int folder_of_exists(const char *path);
 int make_folders_for(const char *path);
 /* Copies src to dst: BT_ERR_NOT_FOUND when src is missing, BT_ERR_NO_FOLDER when dst's folder is. */
 int copy_file(const char *src, const char *dst);
-/* Appends data to the file name on the far side (the stand-in folder's top). */
-int append_far(const char *name, const void *data, size_t size);
+/* Writes data to the file name on the far side (the stand-in folder's top), fopen mode "wb" or "ab". */
+int write_far(const char *name, const char *mode, const void *data, size_t size);
 
 /* File access on the far side, under the stand-in folder's sub-folder dir (NULL: its top). */
 int far_put(const char *dir, const wchar16 *local, const wchar16 *remote, int overwrite, int createFolder);

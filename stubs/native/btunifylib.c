@@ -136,13 +136,7 @@ EXPORT int btComm2PutLogFiles(uint32_t timeout)
     CALL();
     (void)timeout;
     if (!comm2_session) return BT_ERR_NOT_OPEN;
-    char *path = far_path(NULL, "btUnifyLib.log");
-    FILE *f = fopen(path, "wb");
-    free(path);
-    if (!f) return BT_ERR_NO_FOLDER;
-    fwrite(call_log, 1, call_log_len, f);
-    fclose(f);
-    return BT_OK;
+    return write_far("btUnifyLib.log", "wb", call_log, call_log_len);
 }
 
 /* gzip (pack) or gunzip (unpack) src into dst through zlib. */
@@ -235,7 +229,7 @@ EXPORT int btNIResolverRequest(uint32_t adapter, wchar16 *server_ip, uint32_t ti
     char *ip = u8(server_ip), *nick = nickname ? u8(nickname) : strdup(""), *line;
     int ret = BT_ERR_PARAM, n;
     if (ip && inet_pton(AF_INET, ip, &addr) == 1 && (n = asprintf(&line, "%s %u %s\n", ip, adapter, nick)) >= 0) {
-        ret = append_far("resolver.txt", line, n);
+        ret = write_far("resolver.txt", "ab", line, n);
         free(line);
     }
     free(ip); free(nick);
